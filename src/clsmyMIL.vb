@@ -1148,6 +1148,7 @@ Class clsmyMIL
                         If SearchVector < 0 Then
                             If Score(loopi) > SavedPMScore Then
                                 BestMatchNum = loopi
+                                SavedPMScore = Score(loopi)
                             End If
                         Else
                             ' Checking to find the best match from a given point on the search image                              
@@ -1242,6 +1243,7 @@ Class clsmyMIL
                 For loopi As Integer = 0 To UBound(Score)
                     If SearchVector < 0 AndAlso Score(loopi) > SavedPMScore Then
                         BestMatchNum = loopi
+                        SavedPMScore = Score(loopi)
                     End If
                 Next
                 If BestMatchNum < 0 Then

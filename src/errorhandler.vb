@@ -47,10 +47,11 @@ Public Class errorhandler
     ''' </summary>
     Public Sub ProvideFault(ByVal [error] As Exception, ByVal version As MessageVersion, ByRef fault As Message) Implements IErrorHandler.ProvideFault
         ' Create the exception object that we want sent back to the client
-        Dim fe As New FaultException("Server error encountered.")
+        Dim fe As New FaultException("Server error encountered.", New FaultCode("Receiver"))
 
-        ' Create the fault object that will be returned to the client
+        ' Create the fault object that will be returned to the client, under the op's reply action
+        ' so that the client matches it to its call
         Dim msgFault As MessageFault = fe.CreateMessageFault()
-        fault = Message.CreateMessage(version, msgFault, fe.Action)
+        fault = Message.CreateMessage(version, msgFault, OperationContext.Current.IncomingMessageHeaders.Action & "Response")
     End Sub
 End Class

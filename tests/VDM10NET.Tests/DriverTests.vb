@@ -1,0 +1,277 @@
+Imports System.ServiceModel
+Imports System.Threading
+
+''' <summary>
+''' Starts what the program starts: frmDummy on its own UI thread and the service host from the
+''' program's App.config. Terminate ends the UI thread, so the next test starts a new one.
+''' </summary>
+Friend Module TestProgram
+    Private UI As Thread
+    Private Host As ServiceHost
+
+    Sub Start()
+        If UI Is Nothing OrElse Not UI.IsAlive Then
+            Dim ready As New ManualResetEvent(False)
+            UI = New Thread(Sub()
+                                Dim frm As New frmDummy
+                                AddHandler frm.Shown, Sub() ready.Set()
+                                Application.Run(frm)
+                            End Sub)
+            UI.SetApartmentState(ApartmentState.STA)
+            UI.IsBackground = True
+            UI.Start()
+            Assert.True(ready.WaitOne(30000), "frmDummy did not start")
+        End If
+        If Host Is Nothing Then
+            Host = New ServiceHost(GetType(clsDriver))
+            Host.Open()
+        End If
+    End Sub
+
+    ReadOnly Property UIRunning As Boolean
+        Get
+            Return UI.IsAlive
+        End Get
+    End Property
+
+    ' A client of the service, as the controlling program connects, with its callbacks recorded.
+    Function Connect(ByVal rec As CallbackRecorder) As iDriver
+        Dim factory As New DuplexChannelFactory(Of iDriver)(New InstanceContext(rec), New NetTcpBinding(SecurityMode.None), Host.Description.Endpoints(0).Address)
+        Return factory.CreateChannel()
+    End Function
+
+    ' Runs Initialize as the controlling program does and waits for InitDone.
+    Function StartDriver(ByVal rec As CallbackRecorder, Optional ByVal licenses As clsmyMIL.LicenseEnum = 0) As iDriver
+        Start()
+        GetAppDataPath()
+        Directory.CreateDirectory(AppDataPath)
+        If Not File.Exists(Path.Combine(AppDataPath, "ISIVideo.xml")) Then File.Copy(Path.Combine(AppContext.BaseDirectory, "ISIVideo.xml"), Path.Combine(AppDataPath, "ISIVideo.xml"))
+        Dim drv As iDriver = Connect(rec)
+        drv.Initialize("")
+        Assert.True(rec.WaitFor("InitDone"), "no InitDone")
+        gMIL.VideoLicenses = licenses
+        Return drv
+    End Function
+
+    ' The camera's frames: chN.bmp files in MIL_CAMERA_DIR.
+    Function CameraDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "vdm-cam-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Environment.SetEnvironmentVariable("MIL_CAMERA_DIR", dir)
+        Return dir
+    End Function
+
+    Sub OnUI(ByVal work As Action)
+        SyncContext.Send(Sub(state) work(), Nothing)
+    End Sub
+End Module
+
+<CallbackBehavior(ConcurrencyMode:=ConcurrencyMode.Multiple, UseSynchronizationContext:=False)>
+Public Class CallbackRecorder
+    Implements IDriverDuplexCallBack
+
+    Public ReadOnly Calls As New List(Of String)
+
+    Private Sub Record(ByVal text As String)
+        SyncLock Calls
+            Calls.Add(text)
+            Monitor.PulseAll(Calls)
+        End SyncLock
+    End Sub
+
+    Public Function WaitFor(ByVal prefix As String) As Boolean
+        Dim until As Date = Date.Now.AddSeconds(30)
+        SyncLock Calls
+            While Not Calls.Exists(Function(c) c.StartsWith(prefix))
+                If Date.Now > until Then Return False
+                Monitor.Wait(Calls, 500)
+            End While
+        End SyncLock
+        Return True
+    End Function
+
+    Public Sub UpdateStatus(ByVal stat As String, ByVal progress As Double) Implements IDriverDuplexCallBack.UpdateStatus
+        Record("UpdateStatus " & stat)
+    End Sub
+    Public Sub MoveLens(ByVal eqn As Double) Implements IDriverDuplexCallBack.MoveLens
+        Record("MoveLens " & eqn)
+    End Sub
+    Public Sub LEDDimmer(ByVal lednum As Byte, ByVal pwr As Single) Implements IDriverDuplexCallBack.LEDDimmer
+        Record("LEDDimmer " & lednum & " " & pwr)
+    End Sub
+    Public Sub TurnLEDON(ByVal LedNum As Byte) Implements IDriverDuplexCallBack.TurnLEDON
+        Record("TurnLEDON " & LedNum)
+    End Sub
+    Public Sub InitDone() Implements IDriverDuplexCallBack.InitDone
+        Record("InitDone")
+    End Sub
+End Class
+
+Public Class DriverTests
+
+    <Fact>
+    Public Sub InitializeOpensTheWindowsAndTerminateEndsTheProgram()
+        Dim rec As New CallbackRecorder
+        Dim drv As iDriver = StartDriver(rec)
+        Assert.Contains("UpdateStatus Ready", rec.Calls)
+        Assert.True(drv.GetStatus())
+        ' The licence check stays as the program leaves it.
+        gMIL.VideoLicenses = 0
+        Assert.Equal(0S, drv.GetLicenses())
+
+        drv.SetScreen(True)
+        Assert.True(drv.GetScreen())
+        drv.SetTopMost(True)
+        Assert.True(drv.GetTopMost())
+        drv.ShowUserMenu()
+        Dim menuOpen As Boolean
+        OnUI(Sub() menuOpen = Application.OpenForms.OfType(Of frmMain)().Any(Function(f) f.Visible))
+        Assert.True(menuOpen)
+        drv.SetScreen(False)
+        Assert.False(drv.GetScreen())
+
+        File.Delete(Path.Combine(AppDataPath, "ISIVideo.xml"))
+        File.Copy(Path.Combine(AppContext.BaseDirectory, "ISIVideo.xml"), Path.Combine(AppDataPath, "ISIVideo.xml"))
+        drv.Terminate()
+        ' The settings were saved and the program's UI thread ends.
+        Assert.Contains("AlwaysOnTop", File.ReadAllText(Path.Combine(AppDataPath, "ISIVideo.xml")))
+        Dim until As Date = Date.Now.AddSeconds(10)
+        While UIRunning AndAlso Date.Now < until
+            Thread.Sleep(100)
+        End While
+        Assert.False(UIRunning)
+    End Sub
+
+    <Fact>
+    Public Sub FailingOpGivesTheGenericFaultAndTheServiceGoesOn()
+        Dim rec As New CallbackRecorder
+        Dim drv As iDriver = StartDriver(rec)
+        ' There are only 8 channels.
+        Dim ex As FaultException = Assert.Throws(Of FaultException)(Sub() drv.GrabDirection(9, False))
+        Assert.Equal("Server error encountered.", ex.Message)
+        Assert.True(drv.GetStatus())
+    End Sub
+
+    <Fact>
+    Public Sub LedOpsAndCallbacks()
+        Dim rec As New CallbackRecorder
+        Dim drv As iDriver = StartDriver(rec)
+        gVSettings.VChanSettings(2).MirrorY = True
+        Assert.Equal(CByte(1), drv.GrabDirection(2, True))
+        Assert.Equal(CByte(0), drv.GrabDirection(2, False))
+        Assert.Equal(CByte(gVSettings.VChanSettings(3).LEDNum), drv.LEDNumbyVidChan(3))
+
+        drv.LEDNamesChanged({"Ring", "Spot"})
+        Assert.Equal("Spot", gVSettings.LedNames(1))
+
+        ' Each channel takes the power of its own LED, and the window sends the level out.
+        Dim pwr(9) As Single
+        For i As Integer = 0 To 9
+            pwr(i) = 10 * i + 5
+        Next
+        drv.LEDPowerChanged(pwr)
+        Dim userLed As Short = gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDNum
+        Assert.Equal(pwr(userLed - 2), gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDPower)
+        Assert.True(rec.WaitFor("LEDDimmer " & gVSettings.VChanSettings(gMIL.VideoChannel).LEDNum & " " & pwr(userLed - 2)))
+
+        ' LED auto enable turns the user channel's LED on through the client.
+        gVSettings.OverrideLED = True
+        drv.PrepareForOCR(0, 0, 2)
+        Assert.True(rec.WaitFor("TurnLEDON " & gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDNum))
+        gVSettings.OverrideLED = False
+    End Sub
+
+    <Fact>
+    Public Sub FindFocusMovesTheLensThroughTheClient()
+        Dim rec As New CallbackRecorder
+        Dim drv As iDriver = StartDriver(rec)
+        Dim cam As String = CameraDir()
+        Using bmp As New Bitmap(640, 480)
+            Using g As Graphics = Graphics.FromImage(bmp)
+                g.Clear(Color.Gray)
+                g.FillRectangle(Brushes.White, 200, 150, 100, 100)
+            End Using
+            bmp.Save(Path.Combine(cam, "ch" & gMIL.VideoChannel & ".bmp"), Imaging.ImageFormat.Bmp)
+        End Using
+        Dim pos As Integer = drv.FindFocus(10)
+        Assert.InRange(pos, 0, 10)
+        Assert.True(rec.WaitFor("MoveLens 10"))
+        Assert.True(rec.WaitFor("MoveLens " & pos))
+    End Sub
+
+    <Fact>
+    Public Sub ReadsOcrFromACameraFrame()
+        Dim rec As New CallbackRecorder
+        Dim drv As iDriver = StartDriver(rec, clsmyMIL.LicenseEnum.ID_OCR)
+        Dim cam As String = CameraDir()
+        Dim img As Byte(,) = Canvas(200)
+        Write(img, "CA1B", 100, 60)
+        SaveBmp(Path.Combine(cam, "ch2.bmp"), img)
+        drv.PrepareForOCR(0, 0, 2)
+        drv.SetOCRFont(FontFile(cam))
+        Assert.Equal(Path.Combine(cam, "test.mfo"), drv.GetOCRFontFile())
+        drv.SetOCRRegion(80, 40, 400, 120)
+        Dim x1, y1, x2, y2 As Integer
+        drv.GetOCRRegion(x1, y1, x2, y2)
+        Assert.Equal({80, 40, 400, 120}, {x1, y1, x2, y2})
+        Dim s As String = "", score As Double
+        drv.ReadString(s, score)
+        Assert.Equal("CA1B", s)
+        Assert.InRange(score, 99.0, 100.0)
+        Dim scores() As Double = Nothing
+        drv.GetPerCharScore(scores)
+        Assert.Equal(4, scores.Length)
+        Assert.InRange(drv.OCRFirstCharXPos(), 108.5F, 110.5F)
+    End Sub
+
+    <Fact>
+    Public Sub FindShiftFindsTheModelInTheSearchRegion()
+        Dim rec As New CallbackRecorder
+        Dim drv As iDriver = StartDriver(rec, clsmyMIL.LicenseEnum.ModelFinder)
+        Dim cam As String = CameraDir()
+        Dim m As Byte(,) = Model(), img As Byte(,) = Canvas(60)
+        For y As Integer = 0 To 39
+            For x As Integer = 0 To 39
+                img(300 + x, 200 + y) = m(x, y)
+            Next
+        Next
+        SaveBmp(Path.Combine(cam, "ch3.bmp"), img)
+        SaveBmp(Path.Combine(cam, "part.mmf"), m)
+        drv.PrepareForModel(3)
+        drv.LoadModel(Path.Combine(cam, "part.mmf"))
+        drv.FindShiftSearchRegion(200, 100, 500, 400, 120, 120, 20)
+        Dim x0, y0 As Double
+        Assert.True(drv.FindShift(0, x0, y0, -1))
+        Assert.InRange(x0, 319.0, 320.0)
+        Assert.InRange(y0, 219.0, 220.0)
+        Assert.InRange(drv.LastOPAScore(), 99.0, 100.0)
+        ' Out of the allowed shift the first match is still reported, as the routine does.
+        drv.FindShiftSearchRegion(200, 100, 500, 400, 0, 0, 20)
+        Assert.True(drv.FindShift(0, x0, y0, -1))
+    End Sub
+
+    <Fact>
+    Public Sub FindBlobsFindsTheLineRow()
+        Dim rec As New CallbackRecorder
+        Dim drv As iDriver = StartDriver(rec, clsmyMIL.LicenseEnum.IMAGE_ANALYSIS)
+        Dim cam As String = CameraDir()
+        Dim frame As String = Path.Combine(cam, "ch4.bmp")
+        SaveBmp(frame, LineImage())
+        drv.PrepareForED(4, 0)
+        drv.SetOCRRegion(50, 150, 589, 349)
+        Dim x, y As Double
+        Assert.True(drv.FindBlobs(10, x, y))
+        Assert.InRange(y, 239.5, 241.5)
+
+        ' FindBlobs2: method 1 keeps the frame without the line, method 2 finds the line against it.
+        SaveBmp(frame, Canvas(100))
+        drv.PrepareForED(4, 0)
+        Assert.True(drv.FindBlobs2(1, 10, x, y))
+        SaveBmp(frame, LineImage())
+        drv.PrepareForED(4, 0)
+        y = 0
+        Assert.True(drv.FindBlobs2(2, 10, x, y))
+        Assert.InRange(y, 239.5, 241.5)
+    End Sub
+
+End Class

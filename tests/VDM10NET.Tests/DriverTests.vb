@@ -161,8 +161,8 @@ Public Class DriverTests
         Assert.Equal(CByte(0), drv.GrabDirection(2, False))
         Assert.Equal(CByte(gVSettings.VChanSettings(3).LEDNum), drv.LEDNumbyVidChan(3))
 
-        drv.LEDNamesChanged({"Ring", "Spot"})
-        Assert.Equal("Spot", gVSettings.LedNames(1))
+        drv.LEDNamesChanged(Enumerable.Range(1, 10).Select(Function(i) "Lamp" & i).ToArray())
+        Assert.Equal("Lamp2", gVSettings.LedNames(1))
 
         ' Each channel takes the power of its own LED, and the window sends the level out.
         Dim pwr(9) As Single

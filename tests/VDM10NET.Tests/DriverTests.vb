@@ -3,14 +3,14 @@ Imports System.Threading
 
 ''' <summary>
 ''' Starts what the program starts: frmDummy on its own UI thread and the service host from the
-''' program's App.config. Terminate ends the UI thread, so the next test starts a new one.
+''' program's App.config.
 ''' </summary>
 Friend Module TestProgram
     Private UI As Thread
     Private Host As ServiceHost
 
     Sub Start()
-        If UI Is Nothing OrElse Not UI.IsAlive Then
+        If UI Is Nothing Then
             Dim ready As New ManualResetEvent(False)
             UI = New Thread(Sub()
                                 Dim frm As New frmDummy
@@ -34,23 +34,29 @@ Friend Module TestProgram
         End Get
     End Property
 
-    ' A client of the service, as the controlling program connects, with its callbacks recorded.
-    Function Connect(ByVal rec As CallbackRecorder) As iDriver
-        Dim factory As New DuplexChannelFactory(Of iDriver)(New InstanceContext(rec), New NetTcpBinding(SecurityMode.None), Host.Description.Endpoints(0).Address)
-        Return factory.CreateChannel()
-    End Function
+    ' The one controlling program: a client of the service with its callbacks recorded.
+    Friend ReadOnly Recorder As New CallbackRecorder
+    Private Client As iDriver
 
     ' Runs Initialize as the controlling program does and waits for InitDone.
-    Function StartDriver(ByVal rec As CallbackRecorder, Optional ByVal licenses As clsmyMIL.LicenseEnum = 0) As iDriver
+    Function StartDriver(Optional ByVal licenses As clsmyMIL.LicenseEnum = 0) As iDriver
         Start()
+        If Client Is Nothing Then Client = New DuplexChannelFactory(Of iDriver)(New InstanceContext(Recorder), New NetTcpBinding(SecurityMode.None), Host.Description.Endpoints(0).Address).CreateChannel()
+        SyncLock Recorder.Calls
+            Recorder.Calls.Clear()
+        End SyncLock
         GetAppDataPath()
         Directory.CreateDirectory(AppDataPath)
         If Not File.Exists(Path.Combine(AppDataPath, "ISIVideo.xml")) Then File.Copy(Path.Combine(AppContext.BaseDirectory, "ISIVideo.xml"), Path.Combine(AppDataPath, "ISIVideo.xml"))
-        Dim drv As iDriver = Connect(rec)
-        drv.Initialize("")
-        Assert.True(rec.WaitFor("InitDone"), "no InitDone")
+        ' The program makes one video window: the last test's one is closed first.
+        If gVideoCTRL IsNot Nothing AndAlso gVideoCTRL.ParentForm IsNot Nothing Then OnUI(Sub()
+                                                                                             gVideoCTRL.AllowClose = True
+                                                                                             gVideoCTRL.ParentForm.Close()
+                                                                                         End Sub)
+        Client.Initialize("")
+        Assert.True(Recorder.WaitFor("InitDone"), "no InitDone")
         gMIL.VideoLicenses = licenses
-        Return drv
+        Return Client
     End Function
 
     ' The camera's frames: chN.bmp files in MIL_CAMERA_DIR.
@@ -110,13 +116,11 @@ End Class
 Public Class DriverTests
 
     <Fact>
-    Public Sub InitializeOpensTheWindowsAndTerminateEndsTheProgram()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec)
-        Assert.Contains("UpdateStatus Ready", rec.Calls)
+    Public Sub InitializeOpensTheWindows()
+        Dim drv As iDriver = StartDriver()
+        Assert.Contains("UpdateStatus Ready", Recorder.Calls)
         Assert.True(drv.GetStatus())
         ' The licence check stays as the program leaves it.
-        gMIL.VideoLicenses = 0
         Assert.Equal(0S, drv.GetLicenses())
 
         drv.SetScreen(True)
@@ -129,23 +133,11 @@ Public Class DriverTests
         Assert.True(menuOpen)
         drv.SetScreen(False)
         Assert.False(drv.GetScreen())
-
-        File.Delete(Path.Combine(AppDataPath, "ISIVideo.xml"))
-        File.Copy(Path.Combine(AppContext.BaseDirectory, "ISIVideo.xml"), Path.Combine(AppDataPath, "ISIVideo.xml"))
-        drv.Terminate()
-        ' The settings were saved and the program's UI thread ends.
-        Assert.Contains("AlwaysOnTop", File.ReadAllText(Path.Combine(AppDataPath, "ISIVideo.xml")))
-        Dim until As Date = Date.Now.AddSeconds(10)
-        While UIRunning AndAlso Date.Now < until
-            Thread.Sleep(100)
-        End While
-        Assert.False(UIRunning)
     End Sub
 
     <Fact>
     Public Sub FailingOpGivesTheGenericFaultAndTheServiceGoesOn()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec)
+        Dim drv As iDriver = StartDriver()
         ' There are only 8 channels.
         Dim ex As FaultException = Assert.Throws(Of FaultException)(Sub() drv.GrabDirection(9, False))
         Assert.Equal("Server error encountered.", ex.Message)
@@ -154,8 +146,7 @@ Public Class DriverTests
 
     <Fact>
     Public Sub LedOpsAndCallbacks()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec)
+        Dim drv As iDriver = StartDriver()
         gVSettings.VChanSettings(2).MirrorY = True
         Assert.Equal(CByte(1), drv.GrabDirection(2, True))
         Assert.Equal(CByte(0), drv.GrabDirection(2, False))
@@ -172,37 +163,31 @@ Public Class DriverTests
         drv.LEDPowerChanged(pwr)
         Dim userLed As Short = gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDNum
         Assert.Equal(pwr(userLed - 2), gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDPower)
-        Assert.True(rec.WaitFor("LEDDimmer " & gVSettings.VChanSettings(gMIL.VideoChannel).LEDNum & " " & pwr(userLed - 2)))
+        Assert.True(Recorder.WaitFor("LEDDimmer " & gVSettings.VChanSettings(gMIL.VideoChannel).LEDNum & " " & pwr(userLed - 2)))
 
         ' LED auto enable turns the user channel's LED on through the client.
         gVSettings.OverrideLED = True
         drv.PrepareForOCR(0, 0, 2)
-        Assert.True(rec.WaitFor("TurnLEDON " & gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDNum))
+        Assert.True(Recorder.WaitFor("TurnLEDON " & gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDNum))
         gVSettings.OverrideLED = False
     End Sub
 
     <Fact>
     Public Sub FindFocusMovesTheLensThroughTheClient()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec)
+        Dim drv As iDriver = StartDriver()
         Dim cam As String = CameraDir()
-        Using bmp As New Bitmap(640, 480)
-            Using g As Graphics = Graphics.FromImage(bmp)
-                g.Clear(Color.Gray)
-                g.FillRectangle(Brushes.White, 200, 150, 100, 100)
-            End Using
-            bmp.Save(Path.Combine(cam, "ch" & gMIL.VideoChannel & ".bmp"), Imaging.ImageFormat.Bmp)
-        End Using
+        Dim frame As Byte(,) = Canvas(128)
+        Fill(frame, 200, 150, 100, 100, 255)
+        SaveBmp(Path.Combine(cam, "ch" & gMIL.VideoChannel & ".bmp"), frame)
         Dim pos As Integer = drv.FindFocus(10)
         Assert.InRange(pos, 0, 10)
-        Assert.True(rec.WaitFor("MoveLens 10"))
-        Assert.True(rec.WaitFor("MoveLens " & pos))
+        Assert.True(Recorder.WaitFor("MoveLens 10"))
+        Assert.True(Recorder.WaitFor("MoveLens " & pos))
     End Sub
 
     <Fact>
     Public Sub ReadsOcrFromACameraFrame()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec, clsmyMIL.LicenseEnum.ID_OCR)
+        Dim drv As iDriver = StartDriver(clsmyMIL.LicenseEnum.ID_OCR)
         Dim cam As String = CameraDir()
         Dim img As Byte(,) = Canvas(200)
         Write(img, "CA1B", 100, 60)
@@ -226,15 +211,10 @@ Public Class DriverTests
 
     <Fact>
     Public Sub FindShiftFindsTheModelInTheSearchRegion()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec, clsmyMIL.LicenseEnum.ModelFinder)
+        Dim drv As iDriver = StartDriver(clsmyMIL.LicenseEnum.ModelFinder)
         Dim cam As String = CameraDir()
         Dim m As Byte(,) = Model(), img As Byte(,) = Canvas(60)
-        For y As Integer = 0 To 39
-            For x As Integer = 0 To 39
-                img(300 + x, 200 + y) = m(x, y)
-            Next
-        Next
+        Paste(img, m, 300, 200)
         SaveBmp(Path.Combine(cam, "ch3.bmp"), img)
         SaveBmp(Path.Combine(cam, "part.mmf"), m)
         drv.PrepareForModel(3)
@@ -252,8 +232,7 @@ Public Class DriverTests
 
     <Fact>
     Public Sub FindBlobsFindsTheLineRow()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec, clsmyMIL.LicenseEnum.IMAGE_ANALYSIS)
+        Dim drv As iDriver = StartDriver(clsmyMIL.LicenseEnum.IMAGE_ANALYSIS)
         Dim cam As String = CameraDir()
         Dim frame As String = Path.Combine(cam, "ch4.bmp")
         SaveBmp(frame, LineImage())
@@ -272,6 +251,35 @@ Public Class DriverTests
         y = 0
         Assert.True(drv.FindBlobs2(2, 10, x, y))
         Assert.InRange(y, 239.5, 241.5)
+    End Sub
+
+End Class
+
+' Terminate ends the program's UI thread, and Mono's WinForms context serves that thread alone:
+' the class that terminates runs last.
+Public Class TerminateLast
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(ByVal testCollections As IEnumerable(Of ITestCollection)) As IEnumerable(Of ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return testCollections.OrderBy(Function(c) c.DisplayName.EndsWith(NameOf(TerminateTests)))
+    End Function
+End Class
+
+Public Class TerminateTests
+
+    <Fact>
+    Public Sub TerminateSavesTheSettingsAndEndsTheProgram()
+        Dim drv As iDriver = StartDriver()
+        drv.SetScreen(True)
+        File.Copy(Path.Combine(AppContext.BaseDirectory, "ISIVideo.xml"), Path.Combine(AppDataPath, "ISIVideo.xml"), True)
+        drv.Terminate()
+        Assert.Contains("AlwaysOnTop", File.ReadAllText(Path.Combine(AppDataPath, "ISIVideo.xml")))
+        Assert.Equal(MIL.M_NULL, gMIL.App)
+        Dim until As Date = Date.Now.AddSeconds(10)
+        While UIRunning AndAlso Date.Now < until
+            Thread.Sleep(100)
+        End While
+        Assert.False(UIRunning)
     End Sub
 
 End Class

@@ -69,6 +69,14 @@ Friend Module MilTestKit
         Return img
     End Function
 
+    Sub Paste(ByVal img As Byte(,), ByVal part As Byte(,), ByVal x0 As Integer, ByVal y0 As Integer)
+        For y As Integer = 0 To part.GetLength(1) - 1
+            For x As Integer = 0 To part.GetLength(0) - 1
+                img(x0 + x, y0 + y) = part(x, y)
+            Next
+        Next
+    End Sub
+
     Function NewROI(ByVal x As Integer, ByVal y As Integer, ByVal x2 As Integer, ByVal y2 As Integer) As ROI
         Return New ROI With {.X = x, .Y = y, .X2 = x2, .Y2 = y2}
     End Function
@@ -123,7 +131,6 @@ Public Class MILImageTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If gMIL IsNot Nothing Then gMIL.Dispose()
-        gMIL = Nothing
         DeleteDir(Work)
     End Sub
 
@@ -348,7 +355,6 @@ Public Class MILGrabTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ptrTester = Nothing
         If gMIL IsNot Nothing Then gMIL.Dispose()
-        gMIL = Nothing
         DeleteDir(Cam)
     End Sub
 

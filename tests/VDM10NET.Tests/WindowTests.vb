@@ -19,8 +19,7 @@ Public Class WindowTests
 
     <Fact>
     Public Sub VideoWindowToolbar()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec)
+        Dim drv As iDriver = StartDriver()
         Dim cam As String = CameraDir()
         Dim frame As Byte(,) = Canvas(40)
         Fill(frame, 320, 0, 320, 480, 220)
@@ -78,10 +77,10 @@ Public Class WindowTests
                  Assert.False(v.IsDisposed)
                  Assert.False(v.VideoScreen)
              End Sub)
-        Assert.True(rec.WaitFor("TurnLEDON " & gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDNum))
+        Assert.True(Recorder.WaitFor("TurnLEDON " & gVSettings.VChanSettings(gVSettings.UserVideoChan).LEDNum))
         Dim led As Short = gVSettings.VChanSettings(0).LEDNum
-        Assert.True(rec.WaitFor("LEDDimmer " & led & " 100"))
-        Assert.Contains("LEDDimmer " & led & " 99", rec.Calls)
+        Assert.True(Recorder.WaitFor("LEDDimmer " & led & " 100"))
+        Assert.Contains("LEDDimmer " & led & " 99", Recorder.Calls)
         Assert.Equal(220, GreyAt(still, 10, 10))
         Assert.Equal(40, GreyAt(still, 630, 10))
         gVSettings.OverrideLED = False
@@ -89,8 +88,7 @@ Public Class WindowTests
 
     <Fact>
     Public Sub VideoWindowTrackingAndAnnotations()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec)
+        Dim drv As iDriver = StartDriver()
         drv.SetScreen(True)
         Dim v As ctrlVideo = gVideoCTRL
         OnUI(Sub()
@@ -151,16 +149,11 @@ Public Class WindowTests
 
     <Fact>
     Public Sub SettingsDialog()
-        Dim rec As New CallbackRecorder
-        Dim drv As iDriver = StartDriver(rec, clsmyMIL.LicenseEnum.ID_OCR Or clsmyMIL.LicenseEnum.ModelFinder Or clsmyMIL.LicenseEnum.IMAGE_ANALYSIS)
+        Dim drv As iDriver = StartDriver(clsmyMIL.LicenseEnum.ID_OCR Or clsmyMIL.LicenseEnum.ModelFinder Or clsmyMIL.LicenseEnum.IMAGE_ANALYSIS)
         Dim work As String = NewDir()
         Dim img As Byte(,) = LineImage(), m As Byte(,) = Model()
         Write(img, "AB1C", 100, 60)
-        For y As Integer = 0 To 39
-            For x As Integer = 0 To 39
-                img(300 + x, 350 + y) = m(x, y)
-            Next
-        Next
+        Paste(img, m, 300, 350)
         SaveBmp(Path.Combine(work, "img.bmp"), img)
         SaveBmp(Path.Combine(work, "part.mmf"), m)
         drv.SetScreen(True)

@@ -382,7 +382,7 @@ Class clsmyMIL
 
             ' The threshold sits threshPercent of the way from the smallest to the largest line
             ' sum. For example, min 5000, max 20000 and 50 percent give 12500.
-            Dim thresh As Integer = Math.Abs(lineval(maxVal) - lineval(minVal)) * threshPercent / 100 + lineval(minVal)
+            Dim thresh As Integer = Math.Abs(lineval(maxVal) - lineval(minVal)) * Math.Abs(threshPercent) / 100 + lineval(minVal)
 
             ' A positive threshPercent stops at the first rising crossing and a negative one at
             ' the first falling crossing. If no crossing is found, x is left at UBound + 1 on a

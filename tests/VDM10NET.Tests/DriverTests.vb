@@ -253,6 +253,90 @@ Public Class DriverTests
         Assert.InRange(y, 239.5, 241.5)
     End Sub
 
+    <Fact>
+    Public Sub ImageOps()
+        Dim drv As iDriver = StartDriver(clsmyMIL.LicenseEnum.ID_OCR Or clsmyMIL.LicenseEnum.ModelFinder)
+        Dim work As String = NewDir()
+        Dim img As Byte(,) = Canvas(200)
+        Fill(img, 0, 200, 640, 100, 20)
+        Write(img, "AB1C", 100, 60)
+        SaveBmp(Path.Combine(work, "marker.bmp"), img)
+        drv.InitializeED(Path.Combine(work, "marker.bmp"))
+
+        ' Edges: the dark band ends at row 300.
+        Dim roi() As Integer = {100, 250, 200, 100}
+        Dim score As Single
+        Assert.Equal(300, drv.EdgeDetect2(True, roi, True, 50, score))
+        Assert.InRange(score, 70.0F, 71.0F)
+        ' Scanning back up, a negative percentage stops where the rows fall to dark.
+        Assert.Equal(299, drv.EdgeDetect2(True, roi, False, -50, score))
+        drv.SetOCRRegion(100, 250, 299, 349)
+        Dim sc As Double
+        Assert.Equal(300, drv.EdgeDetect(sc))
+
+        ' The OCR font's string size and constraints.
+        drv.SetOCRFont(FontFile(work))
+        Assert.Equal("1ABC", drv.SortedCharList())
+        Assert.Equal(4S, drv.MaxOCRStringSize())
+        drv.SetOCRRegion(80, 40, 400, 120)
+        drv.SetConstraint(0, "B")
+        Dim s As String = "", n As String = "1"
+        drv.ReadStrings(s, sc, n)
+        Assert.Equal("BB1C", s)
+        drv.SetOCRStringSize(3)
+        Assert.Equal(3S, drv.OCRStringSize())
+        s = ""
+        drv.ReadString(s, sc)
+        Assert.Equal("", s)
+
+        drv.SaveScreen(Path.Combine(work, "screen.bmp"))
+        Assert.True(File.Exists(Path.Combine(work, "screen.bmp")))
+        drv.CopyImage(1)
+        drv.SaveScreen(Path.Combine(work, "live.bmp"))
+        Assert.Equal(GreyAt(Path.Combine(work, "screen.bmp"), 5, 5), GreyAt(Path.Combine(work, "live.bmp"), 5, 5))
+
+        Assert.Equal(0S, drv.TotalModels())
+        SaveBmp(Path.Combine(work, "part.mmf"), Model())
+        drv.LoadModel(Path.Combine(work, "part.mmf"))
+        Assert.Equal(1S, drv.TotalModels())
+        Assert.True(drv.ReadModel())
+    End Sub
+
+    <Fact>
+    Public Sub ViewOps()
+        Dim drv As iDriver = StartDriver()
+        drv.SetCallback()
+        Assert.Equal("VDM10NET", drv.ID())
+        Dim descr As String = ""
+        Assert.Equal(1S, drv.CheckHealth(descr, 0))
+        Assert.Equal("OK", descr)
+        Dim devs() As String = Nothing
+        drv.DetectAllNew(devs)
+        Assert.Equal(gVSettings.VChanSettings(7).ChanName, devs(8))
+
+        drv.ShowUserWindow(1, 0, 2)
+        Assert.Equal({2S, 2S}, {gVSettings.UserVideoChan, gMIL.VideoChannel})
+        Assert.True(gVSettings.VChanSettings(2).MirrorX And Not gVSettings.VChanSettings(2).MirrorY)
+        drv.ShowOCR(3)
+        Assert.Equal(3S, gMIL.VideoChannel)
+        drv.RestoreOriginalView()
+        Assert.Equal(2S, gMIL.VideoChannel)
+        drv.PrepareForModel(4)
+        Assert.Equal(1S, drv.Recover(descr))
+        Assert.Equal(2S, gMIL.VideoChannel)
+        drv.ShowAlign()
+        drv.ScreenSetFocus()
+        drv.SetupOpenClose(False)
+        drv.ShowDiagnostics()
+        OnUI(Sub()
+                 Assert.True(gVideoCTRL.VideoScreen)
+                 Assert.True(gVideoCTRL.chkShowRegion.Checked And gVideoCTRL.chkShowTarg.Checked)
+                 Assert.True(Application.OpenForms.OfType(Of frmMain)().Any())
+             End Sub)
+        drv.SetupOpenClose(False)
+        OnUI(Sub() Assert.False(Application.OpenForms.OfType(Of frmMain)().Any()))
+    End Sub
+
 End Class
 
 ' Terminate ends the program's UI thread, and Mono's WinForms context serves that thread alone:

@@ -1,4 +1,3 @@
-Imports System.ServiceModel
 Imports Matrox.MatroxImagingLibrary
 
 ''' <summary>

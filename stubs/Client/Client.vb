@@ -79,6 +79,7 @@ Public Module Client
         Factory = New DuplexChannelFactory(Of iDriver)(New InstanceContext(New Callbacks()), "VDM10NET")
         Proxy = Factory.CreateChannel()
         DirectCast(Proxy, ICommunicationObject).Open()
+        Proxy.SetCallback()
     End Sub
 
     Private Sub RunLine(line As String)

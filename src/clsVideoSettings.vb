@@ -85,8 +85,8 @@ Public Class clsVideoSettings
         Try
 
             ' The existing file is loaded first so that sections this method does not set, such as
-            ' InitDirs, are written back unchanged.
-            ds.ReadXml(XmlPath, XmlReadMode.Auto)
+            ' InitDirs, are written back unchanged. Without one, the settings go into a new file.
+            If File.Exists(XmlPath) Then ds.ReadXml(XmlPath, XmlReadMode.Auto)
 
             SetXMLitem(ds, "General", "Last Font", LastOCRFont)
             SetXMLitem(ds, "General", "FastOCR", FastOCR)

@@ -352,7 +352,7 @@ Class clsmyMIL
 
             MIL.MbufChild2d(ImgBufStill, roi(0), roi(1), roi(2), roi(3), child)
             MIL.MbufGet(child, data)
-            MIL.MbufFree(child)
+            MIL.MbufFree(child) : child = MIL.M_NULL
 
             If hornotVert Then
                 ReDim lineval(UBound(data, 2))
@@ -484,6 +484,7 @@ Class clsmyMIL
             AddChartoAllConstraints(inputCHAR)
 
         Catch ex As Exception
+            ExceptionHandler("ExportChars", ex, ErrModID)
         End Try
     End Sub
 
@@ -1102,6 +1103,7 @@ Class clsmyMIL
         Catch ex As Exception
             ExceptionHandler("GlobalFindBlobLine3", ex, ErrModID)
         Finally
+            Call MIL.MimFree(histoTotal)
             Call MIL.MimFree(ProjResult)
             Call MIL.MbufFree(Background)
             Call MIL.MbufFree(LineImg)
@@ -1154,28 +1156,31 @@ Class clsmyMIL
                             ' Checking to find the best match from a given point on the search image                              
                             Dim searchROI As New ROI
                             searchROI.CopyFrom(CurROI)
+                            ' The match positions are relative to the ROI, so its corners are taken the same way.
+                            searchROI.X2 -= searchROI.X : searchROI.Y2 -= searchROI.Y : searchROI.X = 0 : searchROI.Y = 0
                             Select Case SearchVector
                                 Case 0 ' TopRight
                                     If ((searchROI.X2 - ResultPosX(loopi)) ^ 2 + (searchROI.Y2 - ResultPosY(loopi)) ^ 2 < MinDistance) Or SavedPMScore < 0 Then
-                                        MinDistance = (searchROI.X2 - Xpxl) ^ 2 + (searchROI.Y2 - yPxl) ^ 2
+                                        MinDistance = (searchROI.X2 - ResultPosX(loopi)) ^ 2 + (searchROI.Y2 - ResultPosY(loopi)) ^ 2
                                         BestMatchNum = loopi
                                     End If
                                 Case 1 ' TopLeft
                                     If ((searchROI.X - ResultPosX(loopi)) ^ 2 + (searchROI.Y2 - ResultPosY(loopi)) ^ 2 < MinDistance) Or SavedPMScore < 0 Then
-                                        MinDistance = (searchROI.X - Xpxl) ^ 2 + (searchROI.Y2 - yPxl) ^ 2
+                                        MinDistance = (searchROI.X - ResultPosX(loopi)) ^ 2 + (searchROI.Y2 - ResultPosY(loopi)) ^ 2
                                         BestMatchNum = loopi
                                     End If
                                 Case 2 ' BottomRight
                                     If ((searchROI.X2 - ResultPosX(loopi)) ^ 2 + (searchROI.Y - ResultPosY(loopi)) ^ 2 < MinDistance) Or SavedPMScore < 0 Then
-                                        MinDistance = (searchROI.X2 - Xpxl) ^ 2 + (searchROI.Y - yPxl) ^ 2
+                                        MinDistance = (searchROI.X2 - ResultPosX(loopi)) ^ 2 + (searchROI.Y - ResultPosY(loopi)) ^ 2
                                         BestMatchNum = loopi
                                     End If
                                 Case 3 ' BottomLeft
                                     If ((searchROI.X - ResultPosX(loopi)) ^ 2 + (searchROI.Y - ResultPosY(loopi)) ^ 2 < MinDistance) Or SavedPMScore < 0 Then
                                         BestMatchNum = loopi
-                                        MinDistance = (searchROI.X - Xpxl) ^ 2 + (searchROI.Y - yPxl) ^ 2
+                                        MinDistance = (searchROI.X - ResultPosX(loopi)) ^ 2 + (searchROI.Y - ResultPosY(loopi)) ^ 2
                                     End If
                             End Select
+                            SavedPMScore = Score(BestMatchNum)
                         End If
                     End If
                 Next
@@ -1365,7 +1370,7 @@ Class clsmyMIL
             Catch ex As Exception
                 ExceptionHandler("VideoChannel", ex, ErrModID)
             Finally
-                If prevState Then gMIL.Grab(True)
+                If prevState And Not Grabbing Then gMIL.Grab(True)
             End Try
         End Set
     End Property

@@ -368,6 +368,8 @@ Public Class ctrlVideo
                     ' = 10 gives 140.
                     TrackSPoint.X = CInt(e.X / DispXZoom - PanOffs.X)
                     TrackSPoint.Y = CInt(e.Y / DispYZoom - PanOffs.Y)
+                    ' A pan keeps its start in screen pixels, as a right drag does.
+                    If MouseTrackinProgress = eTrackWhat.disppan Then TrackSPoint = New Point(e.X - PanOffs.X, e.Y - PanOffs.Y)
                     AnnotateDisplay()
 
                 Case System.Windows.Forms.MouseButtons.Right
@@ -379,8 +381,8 @@ Public Class ctrlVideo
                     If RestrictMovement <> 1 Then TrackSPoint.Y = e.Y - PanOffs.Y
             End Select
             ' This placeholder row at index 0 is overwritten by MouseMove with the live
-            ' coordinates and removed by MouseUp.
-            lstStatus.Items.Insert(0, "X= Y=")
+            ' coordinates and removed by MouseUp, so it is added only when a drag is tracked.
+            If MouseTrackinProgress <> eTrackWhat.off Then lstStatus.Items.Insert(0, "X= Y=")
 
         Catch ex As Exception
             ExceptionHandler("Panel1_MouseDown", ex, ErrModID)

@@ -87,7 +87,7 @@ Module modMain
     Public Sub ExceptionHandler(ByVal FuncName As String, ByVal ex As Exception, ByVal ErrSource As String)
         ' ex.Source becomes the message box title. The box blocks the calling thread until the
         ' user answers.
-        gUserMSGBox("[" & FuncName & "] " & ex.Message & vbCr & ex.StackTrace & vbCr, MsgBoxStyle.OkOnly, ex.Source)
+        gUserMSGBox("[" & ErrSource & " " & FuncName & "] " & ex.Message & vbCr & ex.StackTrace & vbCr, MsgBoxStyle.OkOnly, ex.Source)
     End Sub
     '===================================================================
     ' Name: gUserMSGBox
@@ -213,8 +213,8 @@ Module modMain
         ' The whole file is read and rewritten for one setting. To change several settings, use
         ' the DataSet overload and write once.
         Dim xdoc As New DataSet
-        ' Reads the XML document into a dataSet
-        xdoc.ReadXml(xmlFile, XmlReadMode.Auto)
+        ' Reads the XML document into a dataSet; without one, the setting goes into a new file
+        If File.Exists(xmlFile) Then xdoc.ReadXml(xmlFile, XmlReadMode.Auto)
 
         SetXMLitem(Of T)(xdoc, tName, Row, Value)
 
@@ -230,8 +230,8 @@ Module modMain
         ' A default added for a missing item stays in this local DataSet. Nothing is written back
         ' to the file here.
         Dim xdoc As New DataSet
-        ' Reads the XML document into a dataSet
-        xdoc.ReadXml(XMLFile, XmlReadMode.Auto) '
+        ' Reads the XML document into a dataSet; without one, the defaults are returned
+        If File.Exists(XMLFile) Then xdoc.ReadXml(XMLFile, XmlReadMode.Auto) '
 
         ' Return to the caller
         Return GetXMLItem(Of T)(xdoc, tName, Row, DefValue, addIfDoesNotExist)
@@ -254,6 +254,7 @@ Module modMain
 
         tblSection = ev.Tables("Section")
         tblSetting = ev.Tables("Setting")
+        If tblSection Is Nothing Then Return DefValue
         ' Find the section in the section table
         SectRow = tblSection.Select("Name='" & Replace(SectName, "'", "''") & "'")
         ' The section will only exist if someone did a set
@@ -305,6 +306,8 @@ Module modMain
         Dim SectRow() As DataRow
 
 
+        ' A new or empty document gets the Section and Setting tables of the settings file
+        If ev.Tables("Section") Is Nothing Then ev.InferXmlSchema(New StringReader("<ISIVideo><Section Name=""""><Setting Name="""" Value="""" /></Section></ISIVideo>"), Nothing)
         tblSection = ev.Tables("Section")
         tblSetting = ev.Tables("Setting")
 

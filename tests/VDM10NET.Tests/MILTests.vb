@@ -240,6 +240,13 @@ Public Class MILImageTests
         Assert.InRange(x0, 419.0, 420.0)
         Assert.InRange(y0, 319.0, 320.0)
         Assert.InRange(SavedPMScore, 70.0, best - 1)
+
+        ' Both within the shift again; SearchVector 1 takes the one nearest the region's corner
+        ' (X, Y2), counted in the region: the exact copy.
+        TargetXPXL = 150 : TargetYPXL = 150 : MaxShiftPXL = 200
+        Assert.True(gMIL.GlobalFindShiftModel(0, x0, y0, 1))
+        Assert.InRange(x0, 319.0, 320.0)
+        Assert.InRange(y0, 219.0, 220.0)
     End Sub
 
     <Fact>

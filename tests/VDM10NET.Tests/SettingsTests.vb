@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Threading.Tasks
 
 Public Class SettingsTests
 
@@ -84,6 +85,28 @@ Public Class SettingsTests
         ' Without addIfDoesNotExist nothing is added.
         Assert.Equal("x", GetXMLItem(ds, "New Section", "Other", "x", False))
         Assert.Equal("y", GetXMLItem(ds, "New Section", "Other", "y", False))
+    End Sub
+
+    <Fact>
+    Public Sub AFreshInstallWithoutTheFileOrWithAnEmptyOneKeepsItsSettings()
+        Dim dir As String = NewAppData(False)
+        Dim s As New clsVideoSettings
+        s.TargetX = 123
+        Assert.True(Task.Run(AddressOf s.SaveVideoSettings).Wait(10000), "the save stopped at an error box")
+        Dim r As New clsVideoSettings
+        r.RestoreVideoSettings()
+        Assert.Equal(123, r.TargetX)
+
+        File.Delete(Path.Combine(dir, "ISIVideo.xml"))
+        Assert.Equal("", s.GetImageFileInitDir())
+        s.WriteImageFileInitDir("/data/images")
+        Assert.Equal("/data/images", s.GetImageFileInitDir())
+
+        ' An empty document has no tables: a read gives the default, a set adds the tables.
+        Dim ds As New DataSet
+        Assert.Equal(7S, GetXMLItem(ds, "General", "Count", 7S))
+        SetXMLitem(ds, "General", "Count", 9S)
+        Assert.Equal(9S, GetXMLItem(ds, "General", "Count", 7S))
     End Sub
 
     <Fact>

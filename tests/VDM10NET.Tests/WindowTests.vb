@@ -116,6 +116,13 @@ Public Class WindowTests
                  Drag(v, MouseButtons.Right, 100, 100, 130, 90)
                  Assert.Equal("Pan: 30, -10", v.lstStatus.Items(0))
                  Assert.Equal(New Point(30, -10), v.PanOffs)
+                 ' So does a left drag with Pan chosen, at any zoom.
+                 v.cmdPanCenter.PerformClick()
+                 v.cmdZoomIn.PerformClick()
+                 v.cmbTrack.SelectedIndex = 1
+                 Drag(v, MouseButtons.Left, 100, 100, 130, 90)
+                 Assert.Equal(New Point(30, -10), v.PanOffs)
+                 v.cmdPanCenter.PerformClick()
 
                  v.CenterTargetToolStripMenuItem.PerformClick()
                  Assert.Equal({320, 240}, {gVSettings.TargetX, gVSettings.Targety})

@@ -70,7 +70,7 @@ Class clsmyMIL
     End Enum
 
     Public Event ImgProcResult(ByVal Str As String)
-    Public Event ImgProcAtSimple(ByVal X As Integer, ByVal y As Integer, ByVal doShowFlag As Boolean, ByVal M_COLOR_YELLOW As Integer)
+    Public Event ImgProcAtSimple(ByVal X As Integer, ByVal y As Integer, ByVal doShowFlag As Boolean, ByVal Colkey As Integer)
     Public Event MilChanged(ByVal chNum As Short, ByVal isGrabbing As Boolean)
 
 #End Region
@@ -544,7 +544,7 @@ Class clsmyMIL
     'GResult - the Returned string of the processed Image
     'score - The Quality factor of the returned string (0-100%)
     Sub GlobalReadString(ByRef ResultString As String, ByRef score As Double)
-        Dim score1, QFactor(1) As Double
+        Dim score1, MarkPos(1) As Double
         Dim child As MIL_ID = MIL.M_NULL
         Dim RString As MIL_ID = MIL.M_NULL
         Dim CurScore() As Double
@@ -597,15 +597,15 @@ Class clsmyMIL
                         ' This is the left edge and bottom of the first character in image
                         ' coordinates. For example, ROI X 100, position 40 and width 20 give 130.
                         ' With no read result, the marker goes to (0, 0).
-                        QFactor(0) = CurROI.X + CharPosX(0) - CharWidth / 2
-                        QFactor(1) = CurROI.Y + CharPosY(0) + charhight / 2
+                        MarkPos(0) = CurROI.X + CharPosX(0) - CharWidth / 2
+                        MarkPos(1) = CurROI.Y + CharPosY(0) + charhight / 2
                         LastOCRXPosition = CurROI.X + CharPosX(0)
                     End If
                 End If
             Catch
             End Try
 
-            Dim Spot As Point = New Point(QFactor(0), QFactor(1))
+            Dim Spot As Point = New Point(MarkPos(0), MarkPos(1))
 
             RaiseEvent ImgProcResult("Char Scores: " & ScoresInString(LastOCRScore))
             RaiseEvent ImgProcResult("OCR " + ResultString + " - " + score.ToString("F0") + "%")
@@ -622,7 +622,7 @@ Class clsmyMIL
     'score - The Quality factor of the returned string (0-100%)
     'NumOfString - The Number of strings to read on the image
     Sub GlobalReadStrings(ByRef ResultString As String, ByRef score As Double, ByRef NumOfString As String)
-        Dim score1, QFactor(1) As Double
+        Dim score1, MarkPos(1) As Double
         Dim child As MIL_ID = MIL.M_NULL
         Dim RString As MIL_ID = MIL.M_NULL
         Dim CurScore() As Double
@@ -674,8 +674,8 @@ Class clsmyMIL
                         Dim CharWidth, charhight As Double
                         MIL.MocrInquire(OCR, 27, CharWidth)
                         MIL.MocrInquire(OCR, 28, charhight)
-                        QFactor(0) = CurROI.X + CharPosX(0) - CharWidth / 2
-                        QFactor(1) = CurROI.Y + CharPosY(0) + charhight / 2
+                        MarkPos(0) = CurROI.X + CharPosX(0) - CharWidth / 2
+                        MarkPos(1) = CurROI.Y + CharPosY(0) + charhight / 2
                         LastOCRXPosition = CurROI.X + CharPosX(0)
                     End If
                 End If
@@ -684,7 +684,7 @@ Class clsmyMIL
                 ExceptionHandler(ex.Message, ex, ErrModID)
             End Try
 
-            Dim Spot As Point = New Point(QFactor(0), QFactor(1))
+            Dim Spot As Point = New Point(MarkPos(0), MarkPos(1))
             RaiseEvent ImgProcResult("OCR Char Scores: " & ScoresInString(LastOCRScore))
             RaiseEvent ImgProcResult("OCR: " & ResultString & " - " & score.ToString("F1"))
             RaiseEvent ImgProcAtSimple(Spot.X, Spot.Y, True, ColorYellow)

@@ -270,7 +270,7 @@ Public Class ctrlVideo
         End Try
 
     End Sub
-    Private Sub CH0ToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles mnCh0.Click, mnCH1.Click, mnCH2.Click, mnCH3.Click, mnCH4.Click, mnCH5.Click, mnCH6.Click, mnCH7.Click
+    Private Sub mnChannel_Click(sender As System.Object, e As System.EventArgs) Handles mnCh0.Click, mnCH1.Click, mnCH2.Click, mnCH3.Click, mnCH4.Click, mnCH5.Click, mnCH6.Click, mnCH7.Click
         ' Channel numbers are positions in mnChannels. The menu checkmarks are updated by
         ' PostVideoChannelSelect, not here.
         Dim NewVidChan As Integer = Array.IndexOf(mnChannels, sender)
@@ -348,7 +348,7 @@ Public Class ctrlVideo
         lstStatus.Items.Insert(0, nts)
         lstStatus.ResumeLayout()
     End Sub
-    Private Sub Panel1_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlMain.MouseDown
+    Private Sub pnlMain_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlMain.MouseDown
 
         Try
             Select Case e.Button
@@ -389,14 +389,14 @@ Public Class ctrlVideo
         End Try
 
     End Sub
-    Private Sub Panel1_MouseMove(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles pnlMain.MouseMove
+    Private Sub pnlMain_MouseMove(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles pnlMain.MouseMove
         If MouseTrackinProgress = eTrackWhat.off Then Exit Sub
 
         Try
 
             Dim holderpt As New Point(e.X, e.Y)
-            Dim tmp As Double
-            Dim tempy As Double
+            Dim dx As Double
+            Dim dy As Double
             ' Any nonzero RestrictMovement holds the vertical position at the drag start.
             If RestrictMovement <> 0 Then holderpt.Y = TrackSPoint.Y
             TrackEPoint.X = CInt((holderpt.X) / DispXZoom - PanOffs.X)
@@ -407,18 +407,18 @@ Public Class ctrlVideo
             If TrackEPoint.Y < 0 Then TrackEPoint.Y = 0
             If TrackEPoint.X > 639 Then TrackEPoint.X = 639
             If TrackEPoint.Y > 479 Then TrackEPoint.Y = 479
-            tmp = TrackEPoint.X - TrackSPoint.X
-            tempy = TrackEPoint.Y - TrackSPoint.Y
+            dx = TrackEPoint.X - TrackSPoint.X
+            dy = TrackEPoint.Y - TrackSPoint.Y
             lstStatus.Items.Item(0) = ("X=" & CStr(TrackEPoint.X) & " Y=" & CStr(TrackEPoint.Y))
 
             Select Case MouseTrackinProgress
                 Case eTrackWhat.targSize1
                     ' The size is the straight-line drag distance. For example, dx = 30 and dy =
                     ' 40 gives 50.
-                    gVSettings.CrosshairSize = CShort(Math.Sqrt(tmp ^ 2 + tempy ^ 2))
+                    gVSettings.CrosshairSize = CShort(Math.Sqrt(dx ^ 2 + dy ^ 2))
                     AnnotateDisplay()
                 Case eTrackWhat.targSize2
-                    gVSettings.CrossHairSize2 = CShort(Math.Sqrt(tmp ^ 2 + tempy ^ 2))
+                    gVSettings.CrossHairSize2 = CShort(Math.Sqrt(dx ^ 2 + dy ^ 2))
                     AnnotateDisplay()
                 Case eTrackWhat.target
                     ' Unlike TrackEPoint, the target is computed from the raw mouse point and is
@@ -449,7 +449,7 @@ Public Class ctrlVideo
         End Try
 
     End Sub
-    Private Sub Panel1_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlMain.MouseUp
+    Private Sub pnlMain_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pnlMain.MouseUp
         Dim holderpt As New Point(e.X, e.Y)
         Try
             If holderpt.X < 0 Then holderpt.X = 0
@@ -507,8 +507,8 @@ Public Class ctrlVideo
             If chkShowRegion.Checked Then
                 Dim P1 As Point = gMIL.CurROI.P1
                 Dim P2 As Point = gMIL.CurROI.P2
-                Dim tmWHite As Integer = 1073807104
-                MgraColor(Gr, tmWHite)
+                Dim ColorGreen As Integer = 1073807104
+                MgraColor(Gr, ColorGreen)
                 MgraRect(Gr, gMIL.DispIB, P1.X, P1.Y, P2.X, P2.Y)
             End If
 
@@ -716,7 +716,7 @@ Public Class ctrlVideo
             End Try
         End Set
     End Property
-    Private Sub cmdShowRegion_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkShowRegion.CheckedChanged, chkShowResPos.CheckedChanged
+    Private Sub chkShowRegion_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkShowRegion.CheckedChanged, chkShowResPos.CheckedChanged
         Try
             AnnotateDisplay()
         Catch ex As Exception
@@ -823,7 +823,7 @@ Public Class ctrlVideo
         End Try
 
     End Sub
-    Private Sub mnuShowTarg_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkShowTarg.CheckedChanged
+    Private Sub chkShowTarg_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chkShowTarg.CheckedChanged
         Try
             gVSettings.ShowCenter = chkShowTarg.Checked
             ' A zero size would draw nothing, so it defaults to 50 percent.

@@ -101,7 +101,7 @@ Public Class frmMain
         gVideoCTRL.VideoScreen = Not gVideoCTRL.VideoScreen
     End Sub
 
-    Private Sub Command1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdClose.Click
+    Private Sub cmdClose_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdClose.Click
         Me.Close()
     End Sub
 

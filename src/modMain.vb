@@ -29,7 +29,7 @@ Module modMain
     Public DocPath As String
     Public SyncContext As System.Threading.SynchronizationContext
 
-    Private lopContext As IDriverDuplexCallBack = Nothing
+    Private lastCallback As IDriverDuplexCallBack = Nothing
     '===================================================================
     ' Name: gCallback
     ' Written: 10/21/14 
@@ -45,9 +45,9 @@ Module modMain
             ' one. Outside an operation the last captured channel is returned, which is Nothing
             ' until a client has called in.
             If OperationContext.Current IsNot Nothing Then
-                lopContext = OperationContext.Current.GetCallbackChannel(Of IDriverDuplexCallBack)()
+                lastCallback = OperationContext.Current.GetCallbackChannel(Of IDriverDuplexCallBack)()
             End If
-            Return lopContext
+            Return lastCallback
         End Get
     End Property
 

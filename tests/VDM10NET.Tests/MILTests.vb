@@ -413,7 +413,7 @@ Public Class MILGrabTests
         StartMIL()
         ' A callback captured by an earlier test's client would take the lens moves; without one,
         ' the hook moves the in-process tester (ptrTester).
-        GetType(clsmyMIL).Assembly.GetType("VDM10NET.modMain").GetField("lopContext", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        GetType(clsmyMIL).Assembly.GetType("VDM10NET.modMain").GetField("lastCallback", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
         Assert.Null(gCallback)
         ptrTester = lens
         lens.Moves.Clear()

@@ -34,14 +34,12 @@ Public Class ROI
     End Sub
     Public ReadOnly Property P1 As Point
         Get
-            Dim pp As New Point(X, Y)
-            Return pp
+            Return New Point(X, Y)
         End Get
     End Property
     Public ReadOnly Property P2 As Point
         Get
-            Dim pp As New Point(X2, Y2)
-            Return pp
+            Return New Point(X2, Y2)
         End Get
     End Property
 End Class

@@ -289,8 +289,7 @@ Class clsmyMIL
     ''' this, and the hook always returns 0.
     ''' </summary>
     Private Shared Function MoveLensHookFunction(ByVal HookType As MIL_INT, ByVal Position As MIL_INT, ByVal UserDataHookPtr As IntPtr) As MIL_INT
-        Dim ptrZero As IntPtr = IntPtr.Zero
-        If Not ptrZero.Equals(UserDataHookPtr) Then
+        If Not IntPtr.Zero.Equals(UserDataHookPtr) Then
             Dim UserDataHandle As GCHandle = CType(UserDataHookPtr, GCHandle)
             Dim UserData As DigHookUserData = DirectCast(UserDataHandle.Target, DigHookUserData)
             If HookType = 99 Then
@@ -824,9 +823,8 @@ Class clsmyMIL
                 MIL.MblobDraw(Gra, BlobResult, DispIB, 1024, 134217728, MIL.M_DEFAULT)
                 GlobalFindBlobLine = True
             Else
-                Dim dumy As New Point
                 RaiseEvent ImgProcResult("Blob Detect Failed")
-                RaiseEvent ImgProcAtSimple(dumy.X, dumy.Y, False, ColorMagenta)
+                RaiseEvent ImgProcAtSimple(0, 0, False, ColorMagenta)
                 GlobalFindBlobLine = False
             End If
         Catch ex As Exception
@@ -967,9 +965,8 @@ Class clsmyMIL
             Else
                 GlobalFindBlobLine2 = False
                 ClearPrevBlobResults()
-                Dim dumy As New Point
                 RaiseEvent ImgProcResult("Blob Detect Failed")
-                RaiseEvent ImgProcAtSimple(dumy.X, dumy.Y, False, ColorMagenta)
+                RaiseEvent ImgProcAtSimple(0, 0, False, ColorMagenta)
             End If
         Catch ex As Exception
             ExceptionHandler("GlobalFindBlobLine2", ex, ErrModID)

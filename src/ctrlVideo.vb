@@ -169,11 +169,9 @@ Public Class ctrlVideo
 
         Try
             If Me.InvokeRequired Then
-                Dim d As dapplySettingstoformVideo
-                d = New dapplySettingstoformVideo(AddressOf ApplySettingsToFormVideo)
                 Dim args(0) As Object
                 args(0) = NoControls
-                Me.Invoke(d, args)
+                Me.Invoke(delApplySettings, args)
             Else
 
                 For itm As Integer = 0 To tbChannel.DropDownItems.Count - 1
@@ -330,11 +328,9 @@ Public Class ctrlVideo
 
     Public Sub AddNotice(nts As String)
         If Me.InvokeRequired Then
-            Dim d As delAddNotice
-            d = instDelAddNotice
             Dim args(0) As Object
             args(0) = nts
-            Me.Invoke(d, args)
+            Me.Invoke(instDelAddNotice, args)
             Exit Sub
         End If
 
@@ -399,8 +395,8 @@ Public Class ctrlVideo
             Dim dy As Double
             ' Any nonzero RestrictMovement holds the vertical position at the drag start.
             If RestrictMovement <> 0 Then holderpt.Y = TrackSPoint.Y
-            TrackEPoint.X = CInt((holderpt.X) / DispXZoom - PanOffs.X)
-            TrackEPoint.Y = CInt((holderpt.Y) / DispYZoom - PanOffs.Y)
+            TrackEPoint.X = CInt(holderpt.X / DispXZoom - PanOffs.X)
+            TrackEPoint.Y = CInt(holderpt.Y / DispYZoom - PanOffs.Y)
 
             ' The end point is clamped to a 640 x 480 image, from 0 to 639 and 0 to 479.
             If TrackEPoint.X < 0 Then TrackEPoint.X = 0
@@ -409,7 +405,7 @@ Public Class ctrlVideo
             If TrackEPoint.Y > 479 Then TrackEPoint.Y = 479
             dx = TrackEPoint.X - TrackSPoint.X
             dy = TrackEPoint.Y - TrackSPoint.Y
-            lstStatus.Items.Item(0) = ("X=" & CStr(TrackEPoint.X) & " Y=" & CStr(TrackEPoint.Y))
+            lstStatus.Items.Item(0) = "X=" & CStr(TrackEPoint.X) & " Y=" & CStr(TrackEPoint.Y)
 
             Select Case MouseTrackinProgress
                 Case eTrackWhat.targSize1
@@ -441,7 +437,7 @@ Public Class ctrlVideo
 
                 Case eTrackWhat.disppan
                     ' The display is panned by the negative drag distance in screen pixels.
-                    MdispPan(gMIL.Disp, -((holderpt.X - TrackSPoint.X)), -(holderpt.Y - TrackSPoint.Y))
+                    MdispPan(gMIL.Disp, -(holderpt.X - TrackSPoint.X), -(holderpt.Y - TrackSPoint.Y))
                     AnnotateDisplay()
             End Select
         Catch ex As Exception
@@ -560,10 +556,8 @@ Public Class ctrlVideo
                     d(1) = tmpPoint.Y - ArmSize
                     MgraLines(Gr, gMIL.DispIB, 2, a, c, b, d, M_DEFAULT)
                 ElseIf CrossPosX < 0 Then
-                    tmpPoint = New Point(CInt(CrossPosX), CInt(CrossPosY))
                     MgraLine(Gr, gMIL.DispIB, 0, CrossPosY, 639, CrossPosY)
                 ElseIf CrossPosY < 0 Then
-                    tmpPoint = New Point(CInt(CrossPosX), CInt(CrossPosY))
                     MgraLine(Gr, gMIL.DispIB, CrossPosX, 0, CrossPosX, 479)
                 End If
 
@@ -575,14 +569,12 @@ Public Class ctrlVideo
 
     Public Sub ShowCrossAtPos(PosXPXL As Integer, PosYPXL As Integer, Optional DoShow As Boolean = True, Optional Colkey As Integer = 1089522342)
         If Me.InvokeRequired Then
-            Dim d As DelShowCrossAtPos
-            d = iDelShowCross
             Dim args(3) As Object
             args(0) = PosXPXL
             args(1) = PosYPXL
             args(2) = DoShow
             args(3) = Colkey
-            Me.Invoke(d, args)
+            Me.Invoke(iDelShowCross, args)
             Exit Sub
         End If
 
@@ -664,7 +656,7 @@ Public Class ctrlVideo
             If Not ptrTester Is Nothing Then
                 ' This writes to the LED of gMIL.VideoChannel. Only the gCallback path also stores
                 ' the level in LEDPower.
-                ptrTester.LEDIntensity(gVSettings.VChanSettings(gMIL.VideoChannel).LEDNum) = CSng(tmpNum)
+                ptrTester.LEDIntensity(gVSettings.VChanSettings(gMIL.VideoChannel).LEDNum) = tmpNum
             ElseIf Not gCallback Is Nothing Then
                 gCallback.LEDDimmer(CByte(gVSettings.VChanSettings(gMIL.VideoChannel).LEDNum), tmpNum)
                 gVSettings.VChanSettings(gMIL.VideoChannel).LEDPower = tmpNum
@@ -684,11 +676,10 @@ Public Class ctrlVideo
         End Get
 
         Set(Value As Boolean)
-            Dim pVis As Boolean = True
             Try
                 If Value = False Then
                     ParentForm.Hide()
-                ElseIf Value = pVis Then
+                ElseIf Value = True Then
                     ParentForm.Show()
                     TopMost = gVSettings.AlwaysOnTop
                 End If
@@ -867,12 +858,10 @@ Public Class ctrlVideo
 
     Private Sub MILChangedHandler(chNum As Short, grabbing As Boolean)
         If Me.InvokeRequired Then
-            Dim d As delmilchanged
-            d = delMilChangedHandler
             Dim args(1) As Object
             args(0) = chNum
             args(1) = grabbing
-            Me.Invoke(d, args)
+            Me.Invoke(delMilChangedHandler, args)
             Exit Sub
         End If
         ' This is -1 when no item is checked. PostVideoChannelSelect keeps exactly one item

@@ -171,7 +171,7 @@ Public Class frmMain
 
         ' This stores the list index plus two, so index 0 is saved as LEDNum 2. It keeps the same
         ' offset that Load and ChSelect subtract.
-        gVSettings.VChanSettings(ChSelect.SelectedIndex).LEDNum = CShort(CStr(LEDSelect.SelectedIndex + 2))
+        gVSettings.VChanSettings(ChSelect.SelectedIndex).LEDNum = CShort(LEDSelect.SelectedIndex + 2)
 
         If Not ptrTester Is Nothing Then
             txtLEDName.Text = ptrTester.LEDName(LEDSelect.SelectedIndex + 2)

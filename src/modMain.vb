@@ -192,7 +192,7 @@ Module modMain
             WriteLine(File_Out, "NONAME.CSV", LogPath & "\" & GenSN, GenSN, BestMatch, "c:\My Documents\void.stp", 0, 0, OCRScore)
         Catch ex As Exception
             ' A failure shows a modal box, which halts an automated run until acknowledged.
-            modmain.ExceptionHandler("AddInstructionsForRemoteSN", ex, ErrModID)
+            ExceptionHandler("AddInstructionsForRemoteSN", ex, ErrModID)
         Finally
             FileClose(File_Out)
         End Try
@@ -317,10 +317,7 @@ Module modMain
         ' Add if it does not exist
         If SectRow.Length = 0 Then
             ' A missing section is created so the setting below has a parent row.
-            Dim sectRowAdd() As DataRow
-            ReDim sectRowAdd(0)
-            sectRowAdd(0) = tblSection.NewRow
-            SectRow = sectRowAdd
+            SectRow = New DataRow() {tblSection.NewRow}
             SectRow(0)("Name") = SectName
             tblSection.Rows.Add(SectRow(0))
         End If
@@ -341,10 +338,7 @@ Module modMain
         Next
 
         ' Otherwise add rows
-        Dim temp() As DataRow
-        ReDim temp(0)
-        temp(0) = tblSetting.NewRow
-        ChildRows = temp
+        ChildRows = New DataRow() {tblSetting.NewRow}
 
         ChildRows(0)("Name") = Row
         ' Section_Id is copied after the section row was added to its table, so a new section's

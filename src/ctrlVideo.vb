@@ -759,9 +759,9 @@ Public Class ctrlVideo
         Try
             ' Fits the 640 x 480 image into the panel and never magnifies above 1. For example, a
             ' 320 x 240 panel gives 0.5. This replaces any manual zoom.
-            Dim zoomx As Double = pnlMain.ClientRectangle.Width / 640
+            Dim zoomx As Double = pnlMain.ClientRectangle.Width / clsmyMIL.DEFAULT_IMAGE_SIZE_X
 
-            Dim zoomy As Double = pnlMain.ClientRectangle.Height / 480
+            Dim zoomy As Double = pnlMain.ClientRectangle.Height / clsmyMIL.DEFAULT_IMAGE_SIZE_Y
 
 
             If zoomx > 1 Then zoomx = 1

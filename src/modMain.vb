@@ -58,7 +58,7 @@ Module modMain
     Public Sub GetAppDataPath()
         ' Only DocPath is created here. AppDataPath is just composed.
         Dim path As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\"
-        AppDataPath = path & "DalviDor Int'l\BlazerX5"
+        AppDataPath = path & Manufacturer & "\BlazerX5"
 
         path = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\"
         DocPath = path & Manufacturer
